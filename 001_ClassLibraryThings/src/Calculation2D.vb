@@ -89,9 +89,9 @@ Public Class Calculation2D
         Public StPoint As PointType2
         Public EnPoint As PointType2
         Public Sub New(point_nm As Integer)
+            PointNm = point_nm
             StPoint = New PointType2(PointNm)
             EnPoint = New PointType2(PointNm)
-            PointNm = point_nm
             ReDim X1(PointNm)
             ReDim Y1(PointNm)
             ReDim X2(PointNm)
@@ -1218,7 +1218,6 @@ Public Class Calculation2D
                     JdgLineIntSec2S = True       '交差
                 End If
             End If
-            JdgLineIntSec2S = True
         End If
     End Function
 
@@ -1409,7 +1408,7 @@ Public Class Calculation2D
             bx2 = (Y4 - Y3) / (X4 - X3)
             bx3 = Y1 - bx1 * X1
             bx4 = Y3 - bx2 * X3
-            If bx3 - bx4 < 0.0001 Then      '位置ベクトルの外積が平行判定
+            If Abs(bx3 - bx4) < 0.0001 Then      '位置ベクトルの外積が平行判定
                 JdgLineHolizon = True
             End If
         End If
@@ -2387,8 +2386,8 @@ Public Class Calculation2D
         Dim RelPnt As Integer
         Dim VctPnt(3) As Double
         If Y0 = 0 Then
-            d1 = X0 / 2
-            d2 = X0 / 2
+            d1 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
+            d2 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
             d3 = Sqrt(rd1 ^ 2 - d1 ^ 2)
             d4 = Sqrt(rd1 ^ 2 - d1 ^ 2) * -1
         Else
@@ -2404,6 +2403,7 @@ Public Class Calculation2D
                 VctPnt(1) = 0
                 VctPnt(2) = 0
                 VctPnt(3) = 0
+                Return VctPnt
             End If
             d1 = PlsSolution(ax, bx, by2)
             d2 = MnsSolution(ax, bx, by2)
@@ -2474,8 +2474,8 @@ Public Class Calculation2D
         Dim RelPnt As Integer
         Dim VctPnt(3) As Double
         If Y0 = 0 Then
-            d1 = X0 / 2
-            d2 = X0 / 2
+            d1 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
+            d2 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
             d3 = Sqrt(rd1 ^ 2 - d1 ^ 2)
             d4 = -Sqrt(rd1 ^ 2 - d1 ^ 2)
         Else
@@ -2488,6 +2488,7 @@ Public Class Calculation2D
                 VctPnt(1) = 0
                 VctPnt(2) = 0
                 VctPnt(3) = 0
+                Return VctPnt
             End If
             d1 = PlsSolution(ax, bx, by2)
             d2 = MnsSolution(ax, bx, by2)
