@@ -173,9 +173,9 @@ Public Class Textwork
                     End If
                 Next
                 'ポリラインを３以上に分けた時の処理。
-                If indexNo = 1 Then
+                If indexNo = 1 And numRng > 0 Then
                     ReDim Preserve Hairetsu.stPolylineRng(numRng - 1)
-                ElseIf indexNo = 2 Then
+                ElseIf indexNo = 2 And numRng2 > 0 Then
                     ReDim Preserve Hairetsu.stPolylineRng2(numRng2 - 1)
                 End If
             End If
