@@ -65,7 +65,7 @@ Namespace AutoCAD
 
         Private ReadOnly Owner As AcadSelectionSets
         Private ReadOnly Picked As New List(Of Object)
-        Public ReadOnly Property Name As String
+        Private ReadOnly Name As String
 
         Friend Sub New(setName As String, sets As AcadSelectionSets)
             Name = setName

@@ -179,31 +179,24 @@ Public Class Calculation2DTests
         Assert.Equal({1.0, 2.0, 2.0, 3.0}, calc.RowChngLine({2, 3, 1, 2}))
     End Sub
 
-    ' L10. The diagonals of a 10 by 10 square cross at their midpoints, which every test accepts.
-    <Fact>
-    Public Sub L10_CrossingSegmentsAreFoundByEveryTest()
-        Dim c() As Double = {0, 0, 10, 10, 0, 10, 10, 0}
-        Assert.True(calc.JdgLineIntSec(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSecS(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSec2(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSec2S(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSec2L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSec3(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Assert.True(calc.JdgLineIntSec3L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-    End Sub
+    ' The seven crossing tests of L10 on one pair of segments (x1, y1, x2, y2, x3, y3, x4, y4).
+    Private Function EveryCrossingTest(c() As Double) As Boolean()
+        Return {calc.JdgLineIntSec(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSecS(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSec2(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSec2S(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSec2L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSec3(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)),
+                calc.JdgLineIntSec3L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7))}
+    End Function
 
-    ' Segments that are apart, or parallel on two lines, meet in no test.
+    ' L10. The diagonals of a 10 by 10 square cross at their midpoints, which every test accepts.
+    ' Segments that are apart, or parallel on two lines, meet in none.
     <Fact>
-    Public Sub L10_SeparateAndParallelSegmentsDoNotMeet()
-        For Each c In {New Double() {0, 0, 1, 0, 5, 5, 6, 6}, New Double() {0, 0, 10, 0, 0, 5, 10, 5}}
-            Assert.False(calc.JdgLineIntSec(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSecS(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSec2(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSec2S(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSec2L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSec3(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-            Assert.False(calc.JdgLineIntSec3L(c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7)))
-        Next
+    Public Sub L10_CrossingSeparateAndParallelSegments()
+        Assert.All(EveryCrossingTest({0, 0, 10, 10, 0, 10, 10, 0}), Sub(r) Assert.True(r))
+        Assert.All(EveryCrossingTest({0, 0, 1, 0, 5, 5, 6, 6}), Sub(r) Assert.False(r))
+        Assert.All(EveryCrossingTest({0, 0, 10, 0, 0, 5, 10, 5}), Sub(r) Assert.False(r))
     End Sub
 
     ' Where the tests differ: touching ends, near ends, overlapping on one line, zero length.

@@ -8,6 +8,7 @@ Public Class TextworkTests
         Environment.SetEnvironmentVariable("ACAD_DRAWING", path)
         Dim tw As New Textwork
         tw.GetMain()
+        IO.File.Delete(path)
         Return IO.File.ReadAllLines(Hairetsu.sFilePathD_A)
     End Function
 
