@@ -357,12 +357,14 @@ Public Class Calculation2DTests
         Near({xb, (25 - 6 * xb) / 8, xa, (25 - 6 * xa) / 8}, calc.ArcIntSec2(-5, 5, 0, 0, 0, 0, 0, 0, 5, 5, 3, 4))
     End Sub
 
-    ' Circles that do not meet give zeros; a centre on the X axis puts the chord at
+    ' Circles that do not meet give zeros, off the X axis and on it; a centre on the X axis puts the chord at
     ' x = (rd1² - rd2² + X0²) / 2·X0, which for radii 5 and 3 and centre (6,0) is 52/12, y = ±√(25 - x²).
     <Fact>
     Public Sub L17_ApartAndOnTheAxis()
         Near({0, 0, 0, 0}, calc.ArcIntSec(3, 3, 0, 0, 0, 0, 0, 0, 1, 1, 0, 5))
         Near({0, 0, 0, 0}, calc.ArcIntSec2(3, 3, 0, 0, 0, 0, 0, 0, 1, 1, 0, 5))
+        Near({0, 0, 0, 0}, calc.ArcIntSec(3, 3, 0, 0, 0, 0, 0, 0, 1, 1, 5, 0))
+        Near({0, 0, 0, 0}, calc.ArcIntSec2(3, 3, 0, 0, 0, 0, 0, 0, 1, 1, 5, 0))
         Dim x = 52 / 12, y = Sqrt(25 - x ^ 2)
         Near({x, y, x, y}, calc.ArcIntSec(4, 10, 0, 0, 0, 0, 0, 0, 5, 3, 6, 0))
         Near({x, y, x, -y}, calc.ArcIntSec2(4, 10, 0, 0, 0, 0, 0, 0, 5, 3, 6, 0))

@@ -2388,6 +2388,9 @@ Public Class Calculation2D
         If Y0 = 0 Then
             d1 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
             d2 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
+            If rd1 ^ 2 - d1 ^ 2 < 0 Then
+                Return VctPnt
+            End If
             d3 = Sqrt(rd1 ^ 2 - d1 ^ 2)
             d4 = Sqrt(rd1 ^ 2 - d1 ^ 2) * -1
         Else
@@ -2476,6 +2479,9 @@ Public Class Calculation2D
         If Y0 = 0 Then
             d1 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
             d2 = (rd1 ^ 2 - rd2 ^ 2 + X0 ^ 2) / (2 * X0)
+            If rd1 ^ 2 - d1 ^ 2 < 0 Then
+                Return VctPnt
+            End If
             d3 = Sqrt(rd1 ^ 2 - d1 ^ 2)
             d4 = -Sqrt(rd1 ^ 2 - d1 ^ 2)
         Else
