@@ -41,12 +41,14 @@ Public Class TextworkTests
         Assert.Equal({0.0, 0, 0, 50, 50, 50, 50, 0, 0, 0}, Points(Hairetsu.stPolylineRng2))
     End Sub
 
-    ' A polyline that is no ring, after the first ring, leaves that ring in place.
+    ' A polyline that is no ring, after the first ring and after the second, leaves both rings in place.
     <Fact>
-    Public Sub ARingStaysAfterAnOpenPolyline()
-        Dim written = Export("LWPOLYLINE 0 10 50 10 50 60 0 60 0 10", "LWPOLYLINE 0 0 10 0 5 5")
-        Assert.Equal(6 * 8, written.Length)
+    Public Sub RingsStayAfterOpenPolylines()
+        Dim written = Export("LWPOLYLINE 0 10 50 10 50 60 0 60 0 10", "LWPOLYLINE 0 0 10 0 5 5",
+                             "LWPOLYLINE 100 0 150 0 150 50 100 0", "LWPOLYLINE 0 0 10 0 5 5")
+        Assert.Equal(11 * 8, written.Length)
         Assert.Equal({0.0, 10, 50, 10, 50, 60, 0, 60, 0, 10}, Points(Hairetsu.stPolylineRng))
+        Assert.Equal({100.0, 0, 150, 0, 150, 50, 100, 0}, Points(Hairetsu.stPolylineRng2))
     End Sub
 
     ' Nothing picked: the file is emptied, and what an earlier run wrote is gone.
