@@ -1,9 +1,5 @@
 Public Class Textwork
     Sub GetMain()
-        Dim HairetsuXY1(0) As Object
-        Dim HairetsuXY2(0) As Object
-        Dim HairetsuZ1(2) As Double
-        Dim HairetsuZ2(2) As Double
         Dim r As New System.Random()
         Dim i2 As Integer
         Dim numLine As Integer
@@ -12,7 +8,6 @@ Public Class Textwork
         Dim numLineTki As Integer
         Dim ziku As Integer
         Dim indexNo As Integer
-        '追加
         Dim numRng As Integer
         Dim numRng2 As Integer
         Dim sng As String
@@ -40,12 +35,12 @@ Public Class Textwork
         ' vertices gives UBound 7 and (7-1)/2 = 3.
         ziku = -1
 
-        For Each m In ss1
-            If m.ObjectName = "AcDbLine" Then
+        For Each Entity In ss1
+            If Entity.ObjectName = "AcDbLine" Then
                 ziku = ziku + 1
             End If
-            If m.ObjectName = "AcDbPolyline" Then
-                DimCount = UBound(m.Coordinates)
+            If Entity.ObjectName = "AcDbPolyline" Then
+                DimCount = UBound(Entity.Coordinates)
                 ziku = ziku + (DimCount - 1) / 2
             End If
         Next
@@ -91,14 +86,14 @@ Public Class Textwork
                 ' ポリライン・2Dポリラインの場合、座標を取得
 
                 For a = 0 To DimCount - 3 Step 2
-                    Hairetsu.stLine(numLine).stPoint.ptX = Entity.Coordinates(a + 1 - 1)
+                    Hairetsu.stLine(numLine).stPoint.ptX = Entity.Coordinates(a)
                     Hairetsu.stLine(numLine).stPoint.ptY = Entity.Coordinates(a + 1)
                     Hairetsu.stLine(numLine).enPoint.ptX = Entity.Coordinates(a + 2)
                     Hairetsu.stLine(numLine).enPoint.ptY = Entity.Coordinates(a + 3)
 
                     numLine = numLine + 1
 
-                    Hairetsu.stPolyline(numPolyline).ptX = Entity.Coordinates(a + 1 - 1)
+                    Hairetsu.stPolyline(numPolyline).ptX = Entity.Coordinates(a)
                     Hairetsu.stPolyline(numPolyline).ptY = Entity.Coordinates(a + 1)
                     Hairetsu.stPolyline(numPolyline + 1).ptX = Entity.Coordinates(a + 2)
                     Hairetsu.stPolyline(numPolyline + 1).ptY = Entity.Coordinates(a + 3)
@@ -108,11 +103,11 @@ Public Class Textwork
                     ' indexNo selects the target ring. Only the first two polylines that pass the
                     ' closure checks below fill stPolylineRng and stPolylineRng2.
                     If indexNo = 0 Then
-                        Hairetsu.stPolylineRng(numRng).ptX = Entity.Coordinates(a + 1 - 1)
+                        Hairetsu.stPolylineRng(numRng).ptX = Entity.Coordinates(a)
                         Hairetsu.stPolylineRng(numRng).ptY = Entity.Coordinates(a + 1)
                         numRng = numRng + 1
                     ElseIf indexNo = 1 Then
-                        Hairetsu.stPolylineRng2(numRng2).ptX = Entity.Coordinates(a + 1 - 1)
+                        Hairetsu.stPolylineRng2(numRng2).ptX = Entity.Coordinates(a)
                         Hairetsu.stPolylineRng2(numRng2).ptY = Entity.Coordinates(a + 1)
                         numRng2 = numRng2 + 1
                     End If
@@ -204,15 +199,15 @@ L0:
 
             ' Eight values per segment: four from stLine and four from stPolyline. For example,
             ' numLineTki=2 gives 24 entries, 0..23.
-            ReDim Hairetsu.sArrayD_A(((numLineTki + 1) * 8) - 1)
+            ReDim Hairetsu.sArrayD_A((numLineTki + 1) * 8 - 1)
             numLine = 0
             '線分の書き込み
             For i2 = 0 To numLineTki
 
-                Hairetsu.sArrayD_A((numLine)) = Hairetsu.stLine(i2).stPoint.ptX.ToString
-                Hairetsu.sArrayD_A((numLine) + 1) = Hairetsu.stLine(i2).stPoint.ptY.ToString
-                Hairetsu.sArrayD_A((numLine) + 2) = Hairetsu.stLine(i2).enPoint.ptX.ToString
-                Hairetsu.sArrayD_A((numLine) + 3) = Hairetsu.stLine(i2).enPoint.ptY.ToString
+                Hairetsu.sArrayD_A(numLine) = Hairetsu.stLine(i2).stPoint.ptX.ToString
+                Hairetsu.sArrayD_A(numLine + 1) = Hairetsu.stLine(i2).stPoint.ptY.ToString
+                Hairetsu.sArrayD_A(numLine + 2) = Hairetsu.stLine(i2).enPoint.ptX.ToString
+                Hairetsu.sArrayD_A(numLine + 3) = Hairetsu.stLine(i2).enPoint.ptY.ToString
 
                 numLine = numLine + 8
 
@@ -221,10 +216,10 @@ L0:
             numLine = 0
             For i2 = 0 To numLineTki
 
-                Hairetsu.sArrayD_A((numLine) + 4) = Hairetsu.stPolyline((i2 * 2)).ptX
-                Hairetsu.sArrayD_A((numLine) + 5) = Hairetsu.stPolyline((i2 * 2)).ptY
-                Hairetsu.sArrayD_A((numLine) + 6) = Hairetsu.stPolyline((i2 * 2) + 1).ptX
-                Hairetsu.sArrayD_A((numLine) + 7) = Hairetsu.stPolyline((i2 * 2) + 1).ptY
+                Hairetsu.sArrayD_A(numLine + 4) = Hairetsu.stPolyline(i2 * 2).ptX
+                Hairetsu.sArrayD_A(numLine + 5) = Hairetsu.stPolyline(i2 * 2).ptY
+                Hairetsu.sArrayD_A(numLine + 6) = Hairetsu.stPolyline(i2 * 2 + 1).ptX
+                Hairetsu.sArrayD_A(numLine + 7) = Hairetsu.stPolyline(i2 * 2 + 1).ptY
 
                 numLine = numLine + 8
 
