@@ -3407,10 +3407,10 @@ Public Class Calculation2D
             ' Corner between this segment and the next. Both are offset, and the corner is where
             ' the offset lines meet.
             If j <> PointNm2 Then
-                X5 = stLine3.X1(j - 1 + 1)
-                Y5 = stLine3.Y1(j - 1 + 1)
-                X6 = stLine3.X2(j - 1 + 1)
-                Y6 = stLine3.Y2(j - 1 + 1)
+                X5 = stLine3.X1(j)
+                Y5 = stLine3.Y1(j)
+                X6 = stLine3.X2(j)
+                Y6 = stLine3.Y2(j)
                 i = 0
                 ReDim stLine3_3(3)
                 Aryx = VecParaMoveRight(X5, Y5, X6, Y6, HsnRad)
@@ -3428,8 +3428,8 @@ Public Class Calculation2D
                 If Abs(X4 - X7) < 0.001 And Abs(Y4 - Y7) < 0.001 Then
                     stLine2_2.X2(j - 1) = X4
                     stLine2_2.Y2(j - 1) = Y4
-                    stLine2_2.X1(j - 1 + 1) = X4
-                    stLine2_2.Y1(j - 1 + 1) = Y4
+                    stLine2_2.X1(j) = X4
+                    stLine2_2.Y1(j) = Y4
                 Else
                     k = 0
                     ' Corner of the offset outline. It is stored as this edge's end and the next
@@ -3440,8 +3440,8 @@ Public Class Calculation2D
                     Next
                     stLine2_2.X2(j - 1) = stLine4_4(0)
                     stLine2_2.Y2(j - 1) = stLine4_4(1)
-                    stLine2_2.X1(j - 1 + 1) = stLine4_4(0)
-                    stLine2_2.Y1(j - 1 + 1) = stLine4_4(1)
+                    stLine2_2.X1(j) = stLine4_4(0)
+                    stLine2_2.Y1(j) = stLine4_4(1)
                 End If
             ElseIf j = PointNm2 Then
                 X5 = stLine3.X1(0)
