@@ -363,7 +363,6 @@ Public Class Calculation2D
 
     Function AxisToUnitC(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double) As VectorType
         Dim vctxy(1) As Double
-        Dim unitxy(1) As Double
         Dim VctSize As Double
         Dim UnitVct As VectorType = New VectorType
         vctxy(0) = X2 - X1
@@ -473,9 +472,6 @@ Public Class Calculation2D
     ''' </summary>
     Function PntVctRttnOrgnC(X1 As Double, Y1 As Double, AnyX As Double, AnyY As Double, R As Double) As Double()
         Dim vct(1) As Double
-        Dim x As Double, Y As Double
-        x = AnyPnt.ptX
-        Y = AnyPnt.ptY
         vct(0) = X1 * Cos(R) - Y1 * Sin(R) + AnyPnt.ptX
         vct(1) = X1 * Sin(R) + Y1 * Cos(R) + AnyPnt.ptY
         PntVctRttnOrgnC = vct
@@ -483,9 +479,6 @@ Public Class Calculation2D
 
     Function PntVctRttnOrgnWC(X1 As Double, Y1 As Double, AnyX As Double, AnyY As Double, R As Double) As Double()
         Dim vct(1) As Double
-        Dim x As Double, Y As Double
-        x = AnyPnt.ptX
-        Y = AnyPnt.ptY
         R = -1 * R
         vct(0) = X1 * Cos(R) - Y1 * Sin(R) + AnyPnt.ptX
         vct(1) = X1 * Sin(R) + Y1 * Cos(R) + AnyPnt.ptY
@@ -648,7 +641,6 @@ Public Class Calculation2D
     Function NormalVectorRC(Vct As VectorType) As VectorType
         ' Right normal (y, -x), with the same length. Example: (1,0) gives (0,-1) and (0,1) gives
         ' (1,0).
-        Dim vctxy(1) As Double
         Dim Nvct As VectorType = New VectorType
         If Vct.amtX = 0 And Vct.amtY = 0 Then
             Nvct.amtX = 0
@@ -690,7 +682,6 @@ Public Class Calculation2D
     ''' Left normal (-y, x), with the same length. Example: (1,0) gives (0,1).
     ''' </summary>
     Function NormalVectorLC(Vct As VectorType) As VectorType
-        Dim vctxy(1) As Double
         Dim Nvct As VectorType = New VectorType
         If Vct.amtX = 0 And Vct.amtY = 0 Then
             Nvct.amtX = 0
@@ -871,7 +862,7 @@ Public Class Calculation2D
     Function NormalPntToSegLine(pX1 As Double, pY1 As Double, X1 As Double, Y1 As Double, X2 As Double, Y2 As Double) As Double()
         Dim vctxy(3) As Double
         Dim unit1(1) As Double, sumx As Double, sumy As Double
-        Dim i As Integer, tmp1 As Double, j As Integer
+        Dim i As Integer
         Dim dX As Double, dY As Double
         dX = NormalVectorRC(AxisToVectorC(X1, Y1, X2, Y2)).amtX
         dY = NormalVectorRC(AxisToVectorC(X1, Y1, X2, Y2)).amtY
@@ -879,8 +870,7 @@ Public Class Calculation2D
         sumy = pY1 + dY
         i = 0
         For Each tmp In LineIntSec(X1, Y1, X2, Y2, pX1, pY1, sumx, sumy)
-            tmp1 = tmp
-            vctxy(i) = tmp1
+            vctxy(i) = tmp
             i += 1
         Next
         unit1(0) = vctxy(0)
@@ -894,7 +884,6 @@ Public Class Calculation2D
     Function NormalPntToSegLineC(pX1 As Double, pY1 As Double, X1 As Double, Y1 As Double, X2 As Double, Y2 As Double) As PointType
         Dim sumx As Double, sumy As Double
         Dim dX As Double, dY As Double
-        Dim vctxy(1) As Double
         Dim pnt1 As PointType = New PointType
         dX = NormalVectorRC(AxisToVectorC(X1, Y1, X2, Y2)).amtX
         dY = NormalVectorRC(AxisToVectorC(X1, Y1, X2, Y2)).amtY
@@ -912,7 +901,6 @@ Public Class Calculation2D
     ''' both 4 from (0,0)-(10,0). Segments up to 0.0001 long use the distance to (X1, Y1) instead.
     ''' </summary>
     Function LineSegDst(pX1 As Double, pY1 As Double, X1 As Double, Y1 As Double, X2 As Double, Y2 As Double) As Double
-        Dim vctxy(1) As Double
         Dim teibun As Double, teibun2 As Double
         teibun2 = Sqrt((X2 - X1) ^ 2 + (Y2 - Y1) ^ 2)
         If teibun2 <= 0.0001 Then
@@ -1035,7 +1023,6 @@ Public Class Calculation2D
     ''線分が原点となす角度
     Public Function VctAngfrmOrgnC(Vct As VectorType) As Double
         ' Same as SegAngfrmOrgn for a vector; (0,0) returns 1.5π.
-        Dim re As Double
         Dim rad As Double
         Dim x As Double, Y As Double
         Dim pi As Double
@@ -2075,8 +2062,6 @@ Public Class Calculation2D
     ''' </summary>
     Function VecParaMoveRightC(L As Double) As LineType
         Dim l1 As LineType = New LineType
-        Dim mtrx(3) As Double
-        Dim chgX As Double, chgY As Double
         Dim R As Single, umarg As Double
         Dim LX As Double, LY As Double
         Dim LX1 As Double, LY1 As Double, LX2 As Double, LY2 As Double
@@ -2152,7 +2137,6 @@ Public Class Calculation2D
         Dim chgX As Double, chgY As Double
         Dim R As Single, umarg As Double
         Dim LX As Double, LY As Double
-        Dim LY1 As Double
         If Y2 - Y1 = 0 Then
             LX = 0
             LY = L
@@ -2247,11 +2231,9 @@ Public Class Calculation2D
     ''' </summary>
     Function VecParaMoveLeftC(L As Double) As LineType
         Dim l1 As LineType = New LineType
-        Dim mtrx(3) As Double
         Dim R As Single, umarg As Double
         Dim LX As Double, LY As Double
         Dim LX1 As Double, LY1 As Double, LX2 As Double, LY2 As Double
-        Dim chgx As Double
 
         LX1 = stLine.StPoint.ptX
         LY1 = stLine.StPoint.ptY
@@ -2381,7 +2363,7 @@ Public Class Calculation2D
     ''' </summary>
     Function ArcIntSec(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double, rd1 As Double, rd2 As Double, X0 As Double, Y0 As Double) As Double()
         '   (rd1,X0,Y0);rd2,X1,Y1;rd1,X2,Y2)  交点2点ある場合の座標
-        Dim XC As Double, YC As Double, ax As Double, bx As Double, by As Double, by1, by2 As Double, cx As Double
+        Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
         Dim d1 As Double, d2 As Double, d3 As Double, d4 As Double
         Dim RelPnt As Integer
         Dim VctPnt(3) As Double
@@ -2472,7 +2454,7 @@ Public Class Calculation2D
     ''' </summary>
     Function ArcIntSec2(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double, rd1 As Double, rd2 As Double, X0 As Double, Y0 As Double) As Double()
         '   (rd1,X0,Y0);rd2,X1,Y1;rd1,X2,Y2)  交点2点ある場合の座標
-        Dim XC As Double, YC As Double, ax As Double, bx As Double, by As Double, by1, by2 As Double, cx As Double
+        Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
         Dim d1 As Double, d2 As Double, d3 As Double, d4 As Double
         Dim RelPnt As Integer
         Dim VctPnt(3) As Double
@@ -2559,7 +2541,7 @@ Public Class Calculation2D
         '円弧と線分の交点座標(予定)
         ' 線1(X3,Y3,X4,Y4)
         ' 円弧中心(0,0)
-        Dim XC As Double, YC As Double, ax As Double, bx As Double, by As Double, by1, by2 As Double, cx As Double
+        Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
         Dim d1 As Double, d2 As Double, d3 As Double, d4 As Double, RelPnt As Integer
         Dim VctPnt(3) As Double
         Dim Am As Double = 0.001
@@ -2713,7 +2695,7 @@ Public Class Calculation2D
         '円弧と線分の交点座標(予定)
         ' 線1(X3,Y3,X4,Y4)
         ' 円弧中心(0,0)
-        Dim XC As Double, YC As Double, ax As Double, bx As Double, by As Double, by1, by2 As Double, cx As Double
+        Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
         Dim d1 As Double, d2 As Double, d3 As Double, d4 As Double, RelPnt As Integer
         Dim VctPnt(3) As Double
         Dim Am As Double = 0.1
@@ -2860,10 +2842,10 @@ Public Class Calculation2D
     ''' </summary>
     Function JdgPntInPoly(X1 As Double, Y1 As Double) As Boolean
         Dim x3 As Double, y3 As Double, x4 As Double, y4 As Double, x5 As Double, y5 As Double, x6 As Double, y6 As Double
-        Dim i As Integer, x7 As Double, y7 As Double, cnt1 As Integer
+        Dim i As Integer, cnt1 As Integer
         Dim j As Integer, x9 As Double, x10 As Double, y9 As Double, y10 As Double
         Dim k As Integer, x11() As Double, x12() As Double, y11() As Double, y12() As Double
-        Dim mp1, mp2 As Double, pts1, pts2 As Double, cnt2 As Integer, pnt2(3) As Double
+        Dim cnt2 As Integer, pnt2(3) As Double
         JdgPntInPoly = False        '多角形外
         k = Me.BoundNm
         ReDim x11(k)
@@ -2972,11 +2954,11 @@ Public Class Calculation2D
     ''' gets whatever result the crossing count gives.
     ''' </summary>
     Function JdgPntInPoly2(X1 As Double, Y1 As Double) As Boolean
-        Dim x3 As Double, y3 As Double, x4 As Double, y4 As Double, x5 As Double, y5 As Double, x6 As Double, y6 As Double
-        Dim i As Integer, x7 As Double, y7 As Double, cnt1 As Integer
-        Dim j As Integer, x9 As Double, x10 As Double, y9 As Double, y10 As Double
-        Dim k As Integer, x11 As Double, x12 As Double, y11 As Double, y12 As Double
-        Dim mp1, mp2 As Double, pts1, pts2 As Double, cnt2 As Integer, pnt2(3) As Double
+        Dim x3 As Double, y3 As Double, x4 As Double, y4 As Double
+        Dim i As Integer
+        Dim x9 As Double, x10 As Double, y9 As Double, y10 As Double
+        Dim k As Integer
+        Dim cnt2 As Integer
         JdgPntInPoly2 = False        '多角形外
         k = Me.BoundNm
         x9 = 1000000
@@ -3003,10 +2985,10 @@ Public Class Calculation2D
     ''' </summary>
     Function JdgPntInPoly3(X1 As Double, Y1 As Double) As Boolean
         Dim x3 As Double, y3 As Double, x4 As Double, y4 As Double, x5 As Double, y5 As Double, x6 As Double, y6 As Double
-        Dim i As Integer, x7 As Double, y7 As Double, cnt1 As Integer
+        Dim i As Integer, cnt1 As Integer
         Dim j As Integer, x9 As Double, x10 As Double, y9 As Double, y10 As Double
         Dim k As Integer, x11() As Double, x12() As Double, y11() As Double, y12() As Double
-        Dim mp1, mp2 As Double, pts1, pts2 As Double, cnt2 As Integer, pnt2(3) As Double
+        Dim cnt2 As Integer, pnt2(3) As Double
         JdgPntInPoly3 = False        '多角形外
         k = Me.BoundNm
         ReDim x11(k)
@@ -3133,9 +3115,6 @@ Public Class Calculation2D
     ''' 100.02. A vertical line matches only another exactly vertical one.
     ''' </summary>
     Function JdgParallelL(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double) As Boolean
-        Dim p1 As PointType = New PointType
-        Dim p2 As PointType = New PointType
-        Dim amtxy(3) As Double
         Dim angl1 As Double, angl2 As Double
         If X2 - X1 = 0 Then      '線分１平行
             If X4 - X3 = 0 Then
@@ -3164,9 +3143,6 @@ Public Class Calculation2D
     ''' Same as JdgParallelL with a tolerance of 0.0001.
     ''' </summary>
     Function JdgParallel(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double) As Boolean
-        Dim p1 As PointType = New PointType
-        Dim p2 As PointType = New PointType
-        Dim amtxy(3) As Double
         Dim angl1 As Double, angl2 As Double
         If X2 - X1 = 0 Then      '線分１平行
             If X4 - X3 = 0 Then
@@ -3275,12 +3251,11 @@ Public Class Calculation2D
     ''' same square run counter-clockwise grows to 1400 by 1400 and returns False.
     ''' </summary>
     Public Function ChckLine() As Boolean
-        Dim stLine2 As LineType2
         Dim X1 As Double, X2 As Double, X3 As Double, X4 As Double, X5 As Double, X6 As Double, X7 As Double, X8 As Double
         Dim Y1 As Double, Y2 As Double, Y3 As Double, Y4 As Double, Y5 As Double, Y6 As Double, Y7 As Double, Y8 As Double
         Dim i As Integer, j As Integer, k As Integer, L As Integer, PointNm As Integer, PointNm2 As Integer, Cnt As Integer
-        Dim HsnRad As Single, mgn As Double, ptn As PointType2, ptn4 As PointType2, LimitSng As Double
-        Dim XX1 As Double, YY1 As Double, XX2 As Double, YY2 As Double, XX3 As Double, YY3 As Double, XX4 As Double, YY4 As Double, Area1 As Double, Area2 As Double
+        Dim HsnRad As Single, LimitSng As Double
+        Dim Area1 As Double, Area2 As Double
         ' LengthDft of 0 means not set, and 200 is then used as the offset distance.
         If Me.LengthDft = 0 Then
             LimitSng = 200
