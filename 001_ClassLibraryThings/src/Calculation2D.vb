@@ -2847,7 +2847,7 @@ Public Class Calculation2D
         Dim k As Integer, x11() As Double, x12() As Double, y11() As Double, y12() As Double
         Dim cnt2 As Integer, pnt2(3) As Double
         JdgPntInPoly = False        '多角形外
-        k = Me.BoundNm
+        k = BoundNm
         ReDim x11(k)
         ReDim y11(k)
         ReDim x12(k)
@@ -2960,7 +2960,7 @@ Public Class Calculation2D
         Dim k As Integer
         Dim cnt2 As Integer
         JdgPntInPoly2 = False        '多角形外
-        k = Me.BoundNm
+        k = BoundNm
         x9 = 1000000
         x10 = X1 + x9
         y9 = Y1 + 3787
@@ -2990,7 +2990,7 @@ Public Class Calculation2D
         Dim k As Integer, x11() As Double, x12() As Double, y11() As Double, y12() As Double
         Dim cnt2 As Integer, pnt2(3) As Double
         JdgPntInPoly3 = False        '多角形外
-        k = Me.BoundNm
+        k = BoundNm
         ReDim x11(k)
         ReDim y11(k)
         ReDim x12(k)
@@ -3263,8 +3263,8 @@ Public Class Calculation2D
             LimitSng = Me.LengthDft
         End If
         ' Work on a copy so the merging below never changes the shared boundary arrays.
-        Dim stLine3 As LineType2 = New LineType2(Me.BoundNm)
-        For i = 0 To Me.BoundNm
+        Dim stLine3 As LineType2 = New LineType2(BoundNm)
+        For i = 0 To BoundNm
             stLine3.X1(i) = stLineX1(i)
             stLine3.Y1(i) = stLineY1(i)
             stLine3.X2(i) = stLineX2(i)
@@ -3276,7 +3276,7 @@ Public Class Calculation2D
         ' the previous one.
         Do
             If j = 0 Then
-                PointNm = Me.BoundNm
+                PointNm = BoundNm
             Else
                 PointNm = PointNm2
             End If
