@@ -1894,30 +1894,30 @@ Public Class Calculation2D
     ''' (3.268,0), (4.134,2), (5.866,-2) and (6.732,0).
     ''' </summary>
     Function MakeInazuma(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, D As Single) As Double()
-        Dim unitX As Double, unitBx As Double
+        Dim unitX As Double, unitY As Double
         Dim XX As Double, YY As Double, MagX As Double, MagY As Double
         Dim NrmX As Double, NrmY As Double, NrmBx As Double, NrmBy As Double
         Dim mtrx(7) As Double
         Dim Xc As Double = (X1 + X2) / 2
         Dim Yc As Double = (Y1 + Y2) / 2
         unitX = AxisToUnitC(X1, Y1, X2, Y2).amtX
-        unitBx = AxisToUnitC(X1, Y1, X2, Y2).amtY
+        unitY = AxisToUnitC(X1, Y1, X2, Y2).amtY
         NrmBx = NormalVectorLC(AxisToUnitC(X1, Y1, X2, Y2)).amtX
         NrmBy = NormalVectorLC(AxisToUnitC(X1, Y1, X2, Y2)).amtY
         NrmX = NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtX
         NrmY = NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtY
         mtrx(0) = Xc - ((unitX * D * (Sqrt(3)) / 2) / 2)
-        mtrx(1) = Yc - ((unitBx * D * (Sqrt(3)) / 2) / 2)
+        mtrx(1) = Yc - ((unitY * D * (Sqrt(3)) / 2) / 2)
         MagX = Xc - ((unitX * D * (Sqrt(3)) / 2) / 2 / 2)
-        MagY = Yc - ((unitBx * D * (Sqrt(3)) / 2) / 2 / 2)
+        MagY = Yc - ((unitY * D * (Sqrt(3)) / 2) / 2 / 2)
         mtrx(2) = MagX + (NrmBx * D / 2)
         mtrx(3) = MagY + (NrmBy * D / 2)
         XX = Xc + ((unitX * D * (Sqrt(3)) / 2) / 2 / 2)
-        YY = Yc + ((unitBx * D * (Sqrt(3)) / 2) / 2 / 2)
+        YY = Yc + ((unitY * D * (Sqrt(3)) / 2) / 2 / 2)
         mtrx(4) = XX + (NrmX * D / 2)
         mtrx(5) = YY + (NrmY * D / 2)
         mtrx(6) = Xc + ((unitX * D * (Sqrt(3)) / 2) / 2)
-        mtrx(7) = Yc + ((unitBx * D * (Sqrt(3)) / 2) / 2)
+        mtrx(7) = Yc + ((unitY * D * (Sqrt(3)) / 2) / 2)
         MakeInazuma = mtrx
     End Function
 
@@ -3173,7 +3173,7 @@ Public Class Calculation2D
         Dim p1 As PointType = New PointType
         Dim p2 As PointType = New PointType
         Dim amtxy(4) As Double
-        Dim i As Double = Atan(1) * 4
+        Dim pi As Double = Atan(1) * 4
         ''平行判定
         If X2 - X1 = 0 Then      '線分１平行
             If X4 - X3 = 0 Then
@@ -3206,21 +3206,21 @@ Public Class Calculation2D
                 amtxy(1) = (Y1 + Y3) / 2
                 amtxy(2) = (X1 + X3) / 2 + Lng * p1.ptX
                 amtxy(3) = (Y1 + Y3) / 2 + Lng * p1.ptY
-                amtxy(4) = i
+                amtxy(4) = pi
             ElseIf Abs(X1 - X3) < 0.0001 And Abs(Y1 - Y3) < 0.0001 Then '重なる
                 amtxy(0) = X1 + (Lng / 2 * NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtX) * -1
                 amtxy(1) = Y1 + (Lng / 2 * NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtY) * -1
                 amtxy(2) = X1 + Lng / 2 * NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtX
                 amtxy(3) = Y1 + Lng / 2 * NormalVectorRC(AxisToUnitC(X1, Y1, X2, Y2)).amtY
-                amtxy(4) = i * 2
+                amtxy(4) = pi * 2
             End If
         Else
             Xp = LineIntSecC(X1, Y1, X2, Y2, X3, Y3, X4, Y4).ptX
             Yp = LineIntSecC(X1, Y1, X2, Y2, X3, Y3, X4, Y4).ptY
             Dim AngleL As Double, AngleL2 As Double
             AngleL = SegAngle(X1, Y1, X2, Y2, X3, Y3, X4, Y4)
-            If AngleL < i Then  '角度が180ド未満(外角と内角)
-                AngleL2 = (i - AngleL) / 2
+            If AngleL < pi Then  '角度が180ド未満(外角と内角)
+                AngleL2 = (pi - AngleL) / 2
                 Vector.amtX = p1.ptX
                 Vector.amtY = p1.ptY
                 amtxy(0) = Xp
@@ -3228,8 +3228,8 @@ Public Class Calculation2D
                 amtxy(2) = Xp + Lng * VctRotationWC(Vector, AngleL2).amtX
                 amtxy(3) = Yp + Lng * VctRotationWC(Vector, AngleL2).amtY
                 amtxy(4) = AngleL2
-            ElseIf AngleL > i Then
-                AngleL2 = (AngleL - i) / 2
+            ElseIf AngleL > pi Then
+                AngleL2 = (AngleL - pi) / 2
                 Vector.amtX = p1.ptX
                 Vector.amtY = p1.ptY
                 amtxy(0) = Xp
