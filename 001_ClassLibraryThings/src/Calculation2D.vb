@@ -507,29 +507,29 @@ Public Class Calculation2D
     ''' </summary>
     Function VecDirection(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double) As Single
         Dim tempX As Double, tempY As Double
-        Dim RtnStr As Single
+        Dim RtnDir As Single
         tempX = X2 - X1
         tempY = Y2 - Y1
         If tempX > 0 And tempY > 0 Then
-            RtnStr = "1"    '右上
+            RtnDir = 1    '右上
         ElseIf tempX < 0 And tempY > 0 Then
-            RtnStr = "2"    '左上
+            RtnDir = 2    '左上
         ElseIf tempX < 0 And tempY < 0 Then
-            RtnStr = "3"    '左下
+            RtnDir = 3    '左下
         ElseIf tempX > 0 And tempY < 0 Then
-            RtnStr = "4"    '右下
+            RtnDir = 4    '右下
         ElseIf tempX = 0 And tempY = 0 Then
-            RtnStr = 0    '＊停止
+            RtnDir = 0    '＊停止
         ElseIf tempX > 0 And tempY = 0 Then
-            RtnStr = "0.5"  '→
+            RtnDir = 0.5  '→
         ElseIf tempX < 0 And tempY = 0 Then
-            RtnStr = "2.5"  '←
+            RtnDir = 2.5  '←
         ElseIf tempX = 0 And tempY > 0 Then
-            RtnStr = "1.5"  '↑
+            RtnDir = 1.5  '↑
         ElseIf tempX = 0 And tempY < 0 Then
-            RtnStr = "3.5"  '↓
+            RtnDir = 3.5  '↓
         End If
-        VecDirection = RtnStr
+        VecDirection = RtnDir
     End Function
 
     ''' <summary>
