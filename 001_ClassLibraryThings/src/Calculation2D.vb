@@ -2538,7 +2538,7 @@ Public Class Calculation2D
     ''' x, y}. (0,0) means no point; it can only be a real intersection when rd1 is 0.
     ''' </summary>
     Function ArcSegIntSec(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double, rd1 As Double) As Double()
-        '円弧と線分の交点座標(予定)
+        '円弧と線分の交点座標
         ' 線1(X3,Y3,X4,Y4)
         ' 円弧中心(0,0)
         Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
@@ -2692,7 +2692,7 @@ Public Class Calculation2D
     ''' Same as ArcSegIntSec with Am = 0.1.
     ''' </summary>
     Function ArcSegIntSec2(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, X3 As Double, Y3 As Double, X4 As Double, Y4 As Double, rd1 As Double) As Double()
-        '円弧と線分の交点座標(予定)
+        '円弧と線分の交点座標
         ' 線1(X3,Y3,X4,Y4)
         ' 円弧中心(0,0)
         Dim ax As Double, bx As Double, by1, by2 As Double, cx As Double
